@@ -1,0 +1,16 @@
+Public Class Form1
+
+   ''' <summary>
+   ''' Empty starter window; the designer only sets the title.
+   ''' </summary>
+   Public Sub New()
+      MyBase.New()
+
+      'This call is required by the Windows Form Designer.
+      InitializeComponent()
+
+      'Add any initialization after the InitializeComponent() call
+
+   End Sub
+
+End Class

@@ -1,0 +1,4 @@
+Partial Public Class RSForm
+    Inherits System.Windows.Forms.Form
+
+End Class

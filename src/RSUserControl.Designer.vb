@@ -1,0 +1,4 @@
+Partial Public Class RSUserControl
+    Inherits System.Windows.Forms.UserControl
+
+End Class
