@@ -818,7 +818,7 @@ Public Class functions
          ' Empty and null values are skipped, because DBNull.ToString gives "", so the XML field
          ' stays unset. A missing column is traced, and the caller goes on with the next field.
          If r_objDataReader.Item(v_field).ToString <> "" Then
-            m_objSAPApplication.Item(v_field) = r_objDataReader.Item(v_field).ToString
+            m_objSAPApplication(v_field) = r_objDataReader.Item(v_field).ToString
          End If
       Catch ex As Exception
          Tracer.Trace("Adding " & v_field & ". Field name does not match XML field. " & ex.Message, True, "", False)
@@ -831,7 +831,7 @@ Public Class functions
    Private Function addDetails(ByVal v_DBfield As String, ByRef r_objDataReader As OleDb.OleDbDataReader, ByRef r_xmlfield As String)
       Try
          If r_objDataReader.Item(v_DBfield).ToString <> "" Then
-            m_objSAPApplication.Item(r_xmlfield) = r_objDataReader.Item(v_DBfield).ToString
+            m_objSAPApplication(r_xmlfield) = r_objDataReader.Item(v_DBfield).ToString
          End If
       Catch ex As Exception
          Tracer.Trace("Trying to add database field: " & v_DBfield & " to XML field: " & r_xmlfield & " " & ex.Message, True, "", False)
