@@ -48,8 +48,8 @@ Public Class Tracer
 
       ' The setting falls back to a non-empty default, so Substring always has a last character
       ' to test.
-      If (retpath.Substring(retpath.Length - 1) <> "\") Then
-         retpath = retpath & "\"
+      If (retpath.Substring(retpath.Length - 1) <> "/") Then
+         retpath = retpath & "/"
       End If
 
       retpath = Path.Combine(retpath, v_username)
@@ -105,13 +105,13 @@ Public Class Tracer
       Try
 
          If v_filename = "" Then
-            specificFile = GetTraceDir(username) & "\" & "WW.TRC.txt"
+            specificFile = GetTraceDir(username) & "/" & "WW.TRC.txt"
          Else
-            specificFile = GetTraceDir(username) & "\" & "WW." & v_filename & ".txt"
+            specificFile = GetTraceDir(username) & "/" & "WW." & v_filename & ".txt"
          End If
 
          If v_AddToGeneric Then
-            genericFile = GetTraceDir(username) & "\" & "Information.txt"
+            genericFile = GetTraceDir(username) & "/" & "Information.txt"
 
             ' The header is written only when the file is first created, so once per file per
             ' day.

@@ -361,10 +361,10 @@ Public Class functions
          Dim sTempalteID As Object = m_CaptureCommon.GetmasterTemplateID(r_objdatareader.Item("templateid"))
 
          Dim strResolutionSchemaFileName As String = m_CaptureCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "XMLDocumentTemplate")
-         Dim strResolutionSchemaFile As String = IO.Path.Combine(Application.StartupPath & "\schema\", strResolutionSchemaFileName)
+         Dim strResolutionSchemaFile As String = IO.Path.Combine(Application.StartupPath & "/schema/", strResolutionSchemaFileName)
 
          Dim strDatagateSchemaFileName As String = m_CaptureCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "DataSpaceXMLDocument")
-         Dim strDatagateSchemaFile As String = IO.Path.Combine(Application.StartupPath & "\schema\", strDatagateSchemaFileName)
+         Dim strDatagateSchemaFile As String = IO.Path.Combine(Application.StartupPath & "/schema/", strDatagateSchemaFileName)
          Dim r_strapptype As String
 
          'load up the resolution XML schema
@@ -407,9 +407,9 @@ Public Class functions
                ' Example: with Capture.Storage.Location "D:\Capture", serial number "S1" and UID
                ' "U1", the folder is D:\Capture\GeneratedOutput\S1\. It holds U1.XML,
                ' FullplanningProposal.CAB and Planning.XML.
-               Dim strCABLocation As String = strOutputLocation + "\GeneratedOutput\" + r_objdatareader.Item("serialnumber") + "\"
+               Dim strCABLocation As String = strOutputLocation + "/GeneratedOutput/" + r_objdatareader.Item("serialnumber") + "/"
                Dim XMLResolutionLocation As String = IO.Path.Combine(strCABLocation, r_strResolutionXMLFilename)
-               Dim r_strResolutionCabFilename As String = IO.Path.Combine(strOutputLocation + "\GeneratedOutput\" + r_objdatareader.Item("serialnumber") + "\", r_strCabFilename)
+               Dim r_strResolutionCabFilename As String = IO.Path.Combine(strOutputLocation + "/GeneratedOutput/" + r_objdatareader.Item("serialnumber") + "/", r_strCabFilename)
 
 
                'create the directory
@@ -473,7 +473,7 @@ Public Class functions
 
                ' The same Planning.XML path is rebuilt for the attachment list below, so both must
                ' stay identical.
-               m_datagateXMLDoc.Save(IO.Path.Combine(strOutputLocation & "\GeneratedOutput\" & r_objdatareader.Item("serialnumber").ToString & "\", "Planning.XML"))
+               m_datagateXMLDoc.Save(IO.Path.Combine(strOutputLocation & "/GeneratedOutput/" & r_objdatareader.Item("serialnumber").ToString & "/", "Planning.XML"))
                ' Now we move onto the zipping and e-mail components
                Dim alAttachmentnames As New ArrayList
                SqlString = "select * from archive where [serialnumber] = ? "
@@ -496,7 +496,7 @@ Public Class functions
                myReader2.Close()
                ' Datagate wrapper xml doc
                alAttachmentnames.Add(r_strResolutionCabFilename)
-               alAttachmentnames.Add(IO.Path.Combine(strOutputLocation & "\GeneratedOutput\" & r_objdatareader.Item("serialnumber").ToString & "\", "Planning.XML"))
+               alAttachmentnames.Add(IO.Path.Combine(strOutputLocation & "/GeneratedOutput/" & r_objdatareader.Item("serialnumber").ToString & "/", "Planning.XML"))
 
                ' send to the appropriate department
 
@@ -531,7 +531,7 @@ Public Class functions
       Try
          Dim strSchemaXSDPath As String
          Dim strSchemaXML As String = "SAPReplacementDoorsAndWindows1_0.xsd"
-         strSchemaXSDPath = IO.Path.Combine(Application.StartupPath & "\schema\", strSchemaXML)
+         strSchemaXSDPath = IO.Path.Combine(Application.StartupPath & "/schema/", strSchemaXML)
          ' m_objSAPApplication must be assigned before any addDetails call, since addDetails
          ' writes into it.
          m_objSAPApplication = New SAPApplication(Application.StartupPath, strSchemaXSDPath, "Details", "Document")
@@ -606,7 +606,7 @@ Public Class functions
    Public Function RegularisationCertificateSubmission(ByRef r_objdatareader As OleDb.OleDbDataReader) As SAPApplication
       Try
          Dim strSchemaXML As String = "SAPRegularisationCertificate1_0.xsd"
-         Dim strSchemaXSDPath As String = IO.Path.Combine(Application.StartupPath & "\schema\", strSchemaXML)
+         Dim strSchemaXSDPath As String = IO.Path.Combine(Application.StartupPath & "/schema/", strSchemaXML)
          m_objSAPApplication = New SAPApplication(Application.StartupPath, strSchemaXSDPath, "Details", "Document")
 
          'get the name of the Schema file used for the template type
@@ -680,7 +680,7 @@ Public Class functions
    Public Function BuildingNoticeSubmission(ByRef r_objdatareader As OleDb.OleDbDataReader) As SAPApplication
       Try
          Dim strSchemaXML As String = "SAPBuildingNotice1_0.xsd"
-         Dim strSchemaXSDPath As String = IO.Path.Combine(Application.StartupPath & "\schema\", strSchemaXML)
+         Dim strSchemaXSDPath As String = IO.Path.Combine(Application.StartupPath & "/schema/", strSchemaXML)
          m_objSAPApplication = New SAPApplication(Application.StartupPath, strSchemaXSDPath, "Details", "Document")
 
          'get the name of the Schema file used for the template type
@@ -749,7 +749,7 @@ Public Class functions
    Public Function FullPlansSubmission(ByRef r_objDataReader As OleDb.OleDbDataReader) As SAPApplication
       Try
          Dim strSchemaXML As String = "SAPFullPlansSubmission1_0.xsd"
-         Dim strSchemaXSDPath As String = IO.Path.Combine(Application.StartupPath & "\schema\", strSchemaXML)
+         Dim strSchemaXSDPath As String = IO.Path.Combine(Application.StartupPath & "/schema/", strSchemaXML)
          m_objSAPApplication = New SAPApplication(Application.StartupPath, strSchemaXSDPath, "Details", "Document")
 
          'get the name of the Schema file used for the template type

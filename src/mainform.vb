@@ -279,7 +279,7 @@ Public Class mainform
                 metadataconnection = helpfuncs.MakeMetaDataConnection()
                 ' format the date style
                 cDateStyle = Me.DataGrid1.Styles.Add("DateStyle")
-                cDateStyle.Format = "dd-MM-yyyy HH:MM"
+                cDateStyle.Format = "dd-MM-yyyy HH:mm"
                 ' Row 0 is the header row.
                 For GridEntry1 = 1 To Me.DataGrid1.Rows.Count - 1
 
@@ -642,7 +642,7 @@ Public Class mainform
         Me.m_objSAPApplication.XMLFileName = "{" & v_struid & "}"
         ' Per-application output folder. For example, Storage.Location S and serial 1234 give
         ' S\generatedoutput\1234\.
-        outputName = System.Configuration.ConfigurationSettings.AppSettings("Capture.Storage.Location") & "\generatedoutput\" & v_strserail & "\"
+        outputName = System.Configuration.ConfigurationSettings.AppSettings("Capture.Storage.Location") & "/generatedoutput/" & v_strserail & "/"
 
         If Not System.IO.Directory.Exists(outputName) Then
             System.IO.Directory.CreateDirectory(outputName)
@@ -767,7 +767,7 @@ Public Class mainform
                 Dim helpfuncs As New Common
 
                 cDateStyle = Me.DataGrid2.Styles.Add("DateStyle")
-                cDateStyle.Format = "dd-MM-yyyy HH:MM"
+                cDateStyle.Format = "dd-MM-yyyy HH:mm"
                 metadataconnection = helpfuncs.MakeMetaDataConnection()
                 For GridEntry1 = 1 To Me.DataGrid2.Rows.Count - 1
                     ' Lookup failures are swallowed per row, so one bad record does not stop the

@@ -72,18 +72,17 @@ Namespace C1.Win.C1FlexGrid
 
         Default Public Property Item(ByVal row As Integer) As Object
             Get
-                Return m_objGrid.Rows(row)(m_objGrid.Cols.IndexOf(m_objColumn))
+                Return m_objGrid.Rows(row)(m_objColumn.Index)
             End Get
             Set(ByVal Value As Object)
-                m_objGrid.Rows(row)(m_objGrid.Cols.IndexOf(m_objColumn)) = Value
+                m_objGrid.Rows(row)(m_objColumn.Index) = Value
             End Set
         End Property
     End Class
 
-    ' Columns in the grid's order; Move changes that order, and later indexes follow it.
+    ' The grid's columns; Move puts a column at another index, and later indexes follow it.
     Public Class ColumnCollection
         Private m_objGrid As C1FlexGrid
-        Friend Order As New List(Of DataGridViewColumn)
 
         Friend Sub New(ByVal grid As C1FlexGrid)
             m_objGrid = grid
@@ -91,26 +90,23 @@ Namespace C1.Win.C1FlexGrid
 
         Default Public ReadOnly Property Item(ByVal index As Integer) As Column
             Get
-                Return New Column(m_objGrid, Order(index))
+                Return New Column(m_objGrid, m_objGrid.Columns(index))
             End Get
         End Property
-
-        Public ReadOnly Property Count() As Integer
-            Get
-                Return Order.Count
-            End Get
-        End Property
-
-        Friend Function IndexOf(ByVal column As DataGridViewColumn) As Integer
-            Return Order.IndexOf(column)
-        End Function
 
         Public Sub Move(ByVal indexFrom As Integer, ByVal indexTo As Integer)
-            Dim objColumn As DataGridViewColumn = Order(indexFrom)
-            Order.RemoveAt(indexFrom)
-            Order.Insert(indexTo, objColumn)
-            For intIndex As Integer = 0 To Order.Count - 1
-                Order(intIndex).DisplayIndex = intIndex
+            Dim objColumn As DataGridViewColumn = m_objGrid.Columns(indexFrom)
+            Dim objValues As New List(Of Object)
+            For intRow As Integer = 1 To m_objGrid.Rows.Count - 1
+                objValues.Add(m_objGrid.Rows(intRow)(indexFrom))
+            Next
+            m_objGrid.Columns.Remove(objColumn)
+            m_objGrid.Columns.Insert(indexTo, objColumn)
+            For Each objEach As DataGridViewColumn In m_objGrid.Columns
+                objEach.DisplayIndex = objEach.Index
+            Next
+            For intRow As Integer = 1 To m_objGrid.Rows.Count - 1
+                m_objGrid.Rows(intRow)(indexTo) = objValues(intRow - 1)
             Next
         End Sub
     End Class
@@ -127,12 +123,12 @@ Namespace C1.Win.C1FlexGrid
         ' Row 0 gives the column captions.
         Default Public Property Item(ByVal col As Integer) As Object
             Get
-                If m_intRow = 0 Then Return m_objGrid.Cols.Order(col).HeaderText
+                If m_intRow = 0 Then Return m_objGrid.Columns(col).HeaderText
                 Return m_objGrid.Cell(m_intRow, col).Value
             End Get
             Set(ByVal Value As Object)
                 If m_intRow = 0 Then
-                    m_objGrid.Cols.Order(col).HeaderText = CStr(Value)
+                    m_objGrid.Columns(col).HeaderText = CStr(Value)
                 Else
                     m_objGrid.Cell(m_intRow, col).Value = Value
                 End If
@@ -193,7 +189,7 @@ Namespace C1.Win.C1FlexGrid
         End Property
 
         Friend Function Cell(ByVal row As Integer, ByVal col As Integer) As DataGridViewCell
-            Return MyBase.Rows(row - 1).Cells(m_objCols.Order(col).Index)
+            Return MyBase.Rows(row - 1).Cells(col)
         End Function
 
         ' "count,fixed,...": makes that many columns, the first being the fixed one.
@@ -210,15 +206,13 @@ Namespace C1.Win.C1FlexGrid
         Private Sub AddColumn(ByVal column As DataGridViewColumn)
             column.SortMode = DataGridViewColumnSortMode.NotSortable
             Columns.Add(column)
-            m_objCols.Order.Add(column)
         End Sub
 
         ' Keeps the fixed column and removes the rest.
         Private Sub ClearColumns()
             MyBase.Rows.Clear()
-            While m_objCols.Order.Count > 1
-                Columns.Remove(m_objCols.Order(1))
-                m_objCols.Order.RemoveAt(1)
+            While Columns.Count > 1
+                Columns.RemoveAt(1)
             End While
         End Sub
 
