@@ -13,7 +13,7 @@ Public Class ListTests
     Friend Shared Sub AddPlanningMetadata()
         Execute("metadata", "insert into ApplicationForms values (1, 'Householder Application', 'resolution.xml', 'wrapper.xml', 'planning@localhost')")
         Execute("metadata", "insert into AppFormPages values (10, 1, '2002', '1'), (11, 1, '2012', '2')")
-        Execute("metadata", "insert into XMLdocFields values (1, 'PersonFamilyName', 'Applicant|Proposal')")
+        Execute("metadata", "insert into XMLdocFields values (1, 'PersonFamilyName', 'Applicant')")
         Execute("metadata", "insert into Fields (ID_AppFormPage, ID_XMLDocField, ScanImageFieldName, QuestionText, XMLElementName, XMLParentage) values " &
                 "(10, NULL, 'app_title', 'Title', 'PersonTitle', 'Applicant'), (10, 1, 'app_surname', 'Surname', 'PersonFamilyName', 'Applicant'), " &
                 "(10, NULL, 'loc_add1', 'Site', 'AddressLine1', 'SiteLocation'), (10, NULL, 'loc_add2', 'Town', 'AddressLine2', 'SiteLocation'), " &

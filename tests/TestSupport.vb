@@ -198,3 +198,28 @@ Public Class MailReceiver
         m_objListener.Stop()
     End Sub
 End Class
+
+' Files put where the program looks for its schema folder (beside the program that runs, here the
+' test host), removed again on Dispose.
+Public Class SchemaFiles
+    Implements IDisposable
+
+    Private m_objFiles As New List(Of String)
+
+    Public Sub Add(ByVal name As String, ByVal text As String)
+        Dim strFile As String = IO.Path.Combine(Application.StartupPath, "schema", name)
+        IO.Directory.CreateDirectory(IO.Path.GetDirectoryName(strFile))
+        IO.File.WriteAllText(strFile, text)
+        m_objFiles.Add(strFile)
+    End Sub
+
+    Public Sub AddProgramSchemas()
+        For Each strFile As String In IO.Directory.GetFiles(IO.Path.Combine(ProjectDir, "src", "schema"))
+            Add(IO.Path.GetFileName(strFile), IO.File.ReadAllText(strFile))
+        Next
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_objFiles.ForEach(AddressOf IO.File.Delete)
+    End Sub
+End Class
