@@ -405,7 +405,7 @@ Public Class functions
                'set up cab file location
                Dim strOutputLocation As String = System.Configuration.ConfigurationSettings.AppSettings("Capture.Storage.Location")
                ' Example: with Capture.Storage.Location "D:\Capture", serial number "S1" and UID
-               ' "U1", the folder is D:\Capture\GeneratedOutput\S1\. It holds U1.XML,
+               ' "U1", the folder is D:\Capture/GeneratedOutput/S1/. It holds U1.XML,
                ' FullplanningProposal.CAB and Planning.XML.
                Dim strCABLocation As String = strOutputLocation + "/GeneratedOutput/" + r_objdatareader.Item("serialnumber") + "/"
                Dim XMLResolutionLocation As String = IO.Path.Combine(strCABLocation, r_strResolutionXMLFilename)

@@ -641,7 +641,7 @@ Public Class mainform
         ' The uid becomes the XML file name in braces, for example {ABC-999-1234}.
         Me.m_objSAPApplication.XMLFileName = "{" & v_struid & "}"
         ' Per-application output folder. For example, Storage.Location S and serial 1234 give
-        ' S\generatedoutput\1234\.
+        ' S/generatedoutput/1234/.
         outputName = System.Configuration.ConfigurationSettings.AppSettings("Capture.Storage.Location") & "/generatedoutput/" & v_strserail & "/"
 
         If Not System.IO.Directory.Exists(outputName) Then

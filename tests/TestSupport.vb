@@ -65,30 +65,33 @@ Module TestSupport
         Execute(name, IO.File.ReadAllText(IO.Path.Combine(ProjectDir, "stubs", name & ".sql")))
     End Sub
 
-    ' Runs SQL on archive.mdb or metadata.mdb, binding @p1, @p2... to the values.
+    ' A command on archive.mdb or metadata.mdb, with @p1, @p2... bound to the values; its
+    ' connection is open and closes with the command's reader or with Execute.
+    Private Function MakeCommand(ByVal database As String, ByVal sql As String, ByVal values() As Object) As SqliteCommand
+        Dim objConnection As New SqliteConnection("Data Source=" & Path(database & ".mdb") & ";Journal Mode=WAL")
+        objConnection.Open()
+        Dim objCommand As New SqliteCommand(sql, objConnection)
+        For intIndex As Integer = 0 To values.Length - 1
+            objCommand.Parameters.AddWithValue("@p" & (intIndex + 1), values(intIndex))
+        Next
+        Return objCommand
+    End Function
+
     Public Function Execute(ByVal database As String, ByVal sql As String, ByVal ParamArray values() As Object) As Integer
-        Using objConnection As New SqliteConnection("Data Source=" & Path(database & ".mdb") & ";Journal Mode=WAL")
-            objConnection.Open()
-            Using objCommand As New SqliteCommand(sql, objConnection)
-                For intIndex As Integer = 0 To values.Length - 1
-                    objCommand.Parameters.AddWithValue("@p" & (intIndex + 1), values(intIndex))
-                Next
+        Using objCommand As SqliteCommand = MakeCommand(database, sql, values)
+            Try
                 Return objCommand.ExecuteNonQuery()
-            End Using
+            Finally
+                objCommand.Connection.Close()
+            End Try
         End Using
     End Function
 
     Public Function Query(ByVal database As String, ByVal sql As String, ByVal ParamArray values() As Object) As Data.DataTable
-        Using objConnection As New SqliteConnection("Data Source=" & Path(database & ".mdb") & ";Journal Mode=WAL")
-            objConnection.Open()
-            Using objCommand As New SqliteCommand(sql, objConnection)
-                For intIndex As Integer = 0 To values.Length - 1
-                    objCommand.Parameters.AddWithValue("@p" & (intIndex + 1), values(intIndex))
-                Next
-                Dim objTable As New Data.DataTable
-                objTable.Load(objCommand.ExecuteReader())
-                Return objTable
-            End Using
+        Using objCommand As SqliteCommand = MakeCommand(database, sql, values)
+            Dim objTable As New Data.DataTable
+            objTable.Load(objCommand.ExecuteReader(Data.CommandBehavior.CloseConnection))
+            Return objTable
         End Using
     End Function
 
