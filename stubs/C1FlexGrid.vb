@@ -26,14 +26,12 @@ Namespace C1.Win.C1FlexGrid
         End Sub
     End Class
 
-    ' Styles by name; the definition string lists "Name{...}" entries separated by tabs.
+    ' Styles by name. The designer's definition of the built-in styles (fonts, colours) is not
+    ' drawn by this stand-in, so it is not kept.
     Public Class CellStyleCollection
         Private m_objStyles As New Dictionary(Of String, CellStyle)(StringComparer.OrdinalIgnoreCase)
 
         Public Sub New(ByVal definition As String)
-            For Each strEntry As String In definition.Split(ControlChars.Tab)
-                If strEntry.Contains("{") Then Add(strEntry.Substring(0, strEntry.IndexOf("{")))
-            Next
         End Sub
 
         ' Gives the style of that name, made when it is not there yet.
@@ -52,31 +50,22 @@ Namespace C1.Win.C1FlexGrid
             m_objColumn = column
         End Sub
 
-        Public Property Visible() As Boolean
-            Get
-                Return m_objColumn.Visible
-            End Get
+        Public WriteOnly Property Visible() As Boolean
             Set(ByVal Value As Boolean)
                 m_objColumn.Visible = Value
             End Set
         End Property
 
-        Public Property AllowEditing() As Boolean
-            Get
-                Return Not m_objColumn.ReadOnly
-            End Get
+        Public WriteOnly Property AllowEditing() As Boolean
             Set(ByVal Value As Boolean)
                 m_objColumn.ReadOnly = Not Value
             End Set
         End Property
 
-        Default Public Property Item(ByVal row As Integer) As Object
+        Default Public ReadOnly Property Item(ByVal row As Integer) As Object
             Get
                 Return m_objGrid.Rows(row)(m_objColumn.Index)
             End Get
-            Set(ByVal Value As Object)
-                m_objGrid.Rows(row)(m_objColumn.Index) = Value
-            End Set
         End Property
     End Class
 
@@ -127,11 +116,7 @@ Namespace C1.Win.C1FlexGrid
                 Return m_objGrid.Cell(m_intRow, col).Value
             End Get
             Set(ByVal Value As Object)
-                If m_intRow = 0 Then
-                    m_objGrid.Columns(col).HeaderText = CStr(Value)
-                Else
-                    m_objGrid.Cell(m_intRow, col).Value = Value
-                End If
+                m_objGrid.Cell(m_intRow, col).Value = Value
             End Set
         End Property
     End Class
