@@ -62,6 +62,7 @@ Public Class CaptureCommon : Inherits SMTPEMail
                     ResolutionError.WriteErrorOnly(ex.InnerException.ToString, "InnerException details")
                     ex = ex.InnerException
                 End While
+                Return SMTPEMail.ClassResult.RESULT_ERROR_MESSAGE_SEND
             End Try
         Catch expError As System.Exception
             errorMessage = expError.ToString
@@ -78,9 +79,10 @@ Public Class CaptureCommon : Inherits SMTPEMail
     End Function
 
     Public Function PopulateGenericItems(ByRef m_objResolutionXMLDoc As System.Xml.XmlDocument, ByRef r_objDataReader As System.Data.OleDb.OleDbDataReader) As Boolean
+        Dim oleconn As OleDbConnection
         Try
             'need to lookup questions in the application form
-            Dim oleconn As OleDbConnection = MakeMetaDataConnection()
+            oleconn = MakeMetaDataConnection()
             Dim strsql As String = "SELECT Fields.*, AppFormPages.TemplateID  FROM AppFormPages INNER JOIN Fields ON AppFormPages.ID_AppFormPage = Fields.ID_AppFormPage" & _
             " WHERE (((AppFormPages.TemplateID)=?));"
             Dim oleCmd As OleDbCommand = New OleDbCommand(strsql, oleconn)
@@ -122,6 +124,8 @@ Public Class CaptureCommon : Inherits SMTPEMail
         Catch expError As System.Exception
             ResolutionError.detailedError(expError.Message, "Error in PopulateGenericItems", False)
             Return False
+        Finally
+            If Not oleconn Is Nothing Then oleconn.Close()
         End Try
 
 
@@ -311,15 +315,15 @@ Public Class CaptureCommon : Inherits SMTPEMail
         Dim strNewFileName As String
         Dim strDocName As String
         Dim cbok As Boolean
+        ' A connection with an open data reader cannot run another command, so the updates use
+        ' a second connection built from the same string. Both are closed on every path.
+        Dim oleconnread As New OleDbConnection
+        Dim oleconnupdate As New OleDbConnection
 
         Try
 
-            ' A connection with an open data reader cannot run another command, so the updates use
-            ' a second connection built from the same string.
-            Dim oleconnread As New OleDbConnection
             oleconnread.ConnectionString = r_ConnString
             oleconnread.Open()
-            Dim oleconnupdate As New OleDbConnection
             oleconnupdate.ConnectionString = r_ConnString
 
             Dim oleCmd As OleDbCommand
@@ -398,7 +402,7 @@ Public Class CaptureCommon : Inherits SMTPEMail
                     oleCmdupdate.Dispose()
                     oleconnupdate.Close()
                     Dim objcommon As New Common
-                    objcommon.addfileAttachmentLeavesPP(v_objXMLdocument, strNewFileName, st, oleDR.Item("cabfilename").ToString, v_apptype)
+                    objcommon.addfileAttachmentLeavesPP(v_objXMLdocument, strNewFileName, st, If(strCABFileName, ""), v_apptype)
                 End If
             End While
             oleDR.Close()
@@ -413,6 +417,10 @@ Public Class CaptureCommon : Inherits SMTPEMail
             MsgBox(ex.Message)
             MsgBox(ex.Source)
             Return False
+        Finally
+            ' Closing the connections also closes the reader and rolls back an open transaction.
+            oleconnread.Close()
+            oleconnupdate.Close()
         End Try
 
     End Function
@@ -581,6 +589,7 @@ Public Class CaptureCommon : Inherits SMTPEMail
                 ' columns throws and stops the remaining questions.
                 addDetailsPlanning(XMLDoc, oleDAT.Item("ScanImageFieldName"), r_objDataReader, oleDAT.Item("XMLelementName"), oleDAT.Item("XMLParentage"))
             End While
+            oleDAT.Close()
         Catch expError As System.Exception
             ResolutionError.detailedError(expError.Message, "Populating Wrapper Fields", False)
         End Try
@@ -634,10 +643,11 @@ Public Class CaptureCommon : Inherits SMTPEMail
     ''' Item(0) throws, the error is logged and Nothing is returned.
     ''' </summary>
     Public Function GetApplicationFormInfo(ByRef r_templateID As String, ByRef r_fieldname As String) As String
+        Dim dbConn As OleDbConnection
         Try
             Dim strSQL As String
             Dim name As String
-            Dim dbConn As OleDbConnection = MakeMetaDataConnection()
+            dbConn = MakeMetaDataConnection()
             strSQL = "select " & r_fieldname & " from applicationforms where id_appform = (select id_appform from appformpages where templateid=?)"
             Dim oleCmd As OleDbCommand = New OleDbCommand(strSQL, dbConn)
             oleCmd.CommandType = CommandType.Text
@@ -651,12 +661,15 @@ Public Class CaptureCommon : Inherits SMTPEMail
         Catch expError As System.Exception
             ResolutionError.detailedError(expError.Message, "Getting application form information", False)
             Exit Function
+        Finally
+            If Not dbConn Is Nothing Then dbConn.Close()
         End Try
     End Function
 
     Public Function GetmasterTemplateID(ByRef r_templateID) As String
+        Dim dbConn As OleDbConnection
         Try
-            Dim dbConn As OleDbConnection = MakeMetaDataConnection()
+            dbConn = MakeMetaDataConnection()
 
             Dim strSQL As String
             ' Page 1 of the same application form holds the master template; pagenumber is
@@ -676,6 +689,8 @@ Public Class CaptureCommon : Inherits SMTPEMail
         Catch expError As System.Exception
             ResolutionError.detailedError(expError.Message, "Getting master Template ID", False)
             Exit Function
+        Finally
+            If Not dbConn Is Nothing Then dbConn.Close()
         End Try
 
     End Function
@@ -723,7 +738,9 @@ Public Class CaptureCommon : Inherits SMTPEMail
                                         bAdddata = False
                                     End If
                                     If bAdddata Then
-                                        strsqlallvariants = "update archive set " & fldname & " = '" & archivedatards.Item(i) & "' where recordid = " & docsds.Item("recordid")
+                                        ' Quotes are doubled, as in the queries above.
+                                        strsqlallvariants = "update archive set " & fldname & " = '" & Replace(archivedatards.Item(i).ToString, "'", "''") & "' where recordid = " & docsds.Item("recordid")
+                                        getArchiveDataSet(strsqlallvariants, m_strconnection).Close()
                                     End If
                                 End If
                             End If
@@ -813,7 +830,7 @@ Public Class CaptureCommon : Inherits SMTPEMail
     End Function
 
     ''' <summary>
-    ''' A new connection is opened on every call.
+    ''' A new connection is opened on every call; closing the returned reader closes it.
     ''' </summary>
     Private Function getArchiveDataSet(ByRef r_strsql As String, ByRef r_connstring As String) As OleDb.OleDbDataReader
         Try
@@ -821,7 +838,7 @@ Public Class CaptureCommon : Inherits SMTPEMail
             Dim oledc As OleDbCommand = New OleDbCommand(r_strsql, dbconn)
             oledc.CommandType = CommandType.Text
             Dim r As OleDbDataReader
-            r = oledc.ExecuteReader
+            r = oledc.ExecuteReader(CommandBehavior.CloseConnection)
             Return r
         Catch expError As System.Exception
             ResolutionError.detailedError(expError.Message, "Carrying out SQL action against archive database", False)
@@ -842,7 +859,8 @@ Public Class CaptureCommon : Inherits SMTPEMail
              " FROM (AppFormPages INNER JOIN Fields ON AppFormPages.ID_AppFormPage = Fields.ID_AppFormPage) " & _
              "INNER JOIN XMLdocFields ON Fields.ID_XMLDocField = XMLdocFields.ID_XMLDocField" & _
              " WHERE (((AppFormPages.ID_AppForm)=" & v_appformID & "));"
-            Return getMetaDataSet(strsql, dbconn)
+            ' Closing the returned reader closes dbconn.
+            Return New OleDbCommand(strsql, dbconn).ExecuteReader(CommandBehavior.CloseConnection)
         Catch expError As System.Exception
             ResolutionError.detailedError(expError.Message, "Getting Wrapper Questions", False)
             Exit Function

@@ -80,6 +80,8 @@ Public Class Common
         Catch ex As Exception
             Tracer.Trace("Error in PopulateGenericItems" & ex.Message, True, "", False)
             Return False
+        Finally
+            If Not conn Is Nothing Then conn.Close()
         End Try
     End Function
 
@@ -133,6 +135,7 @@ Public Class Common
                     Tracer.Trace("InnerException details" & objException.InnerException.ToString, True, "", False)
                     objException = objException.InnerException
                 Loop
+                Return ClassResult.RESULT_ERROR_MESSAGE_SEND
             End Try
         Catch exError As Exception
             errorMessage = exError.ToString
@@ -392,7 +395,7 @@ Public Class Common
 
                     'Add XML file leaf
                     objCommon = New Common()
-                    objCommon.addfileAttachmentLeavesPP(v_objXMLdocument, strCheckFileName, tempFilePath, objOleDbDataReader("cabfilename").ToString, v_apptype)
+                    objCommon.addfileAttachmentLeavesPP(v_objXMLdocument, strCheckFileName, tempFilePath, strCABFilePath & "", v_apptype)
                 End If
             End While
             objOleDbDataReader.Close()
@@ -406,6 +409,10 @@ Public Class Common
             MsgBox(exError.Message)
             MsgBox(exError.Source)
             Return False
+        Finally
+            ' Closing the connections also closes the reader and rolls back an open transaction.
+            If Not objOleDbConnection Is Nothing Then objOleDbConnection.Close()
+            If Not objOleDbConnectionLOCAL Is Nothing Then objOleDbConnectionLOCAL.Close()
         End Try
     End Function
 
@@ -568,6 +575,7 @@ Public Class Common
             While objDataReader.Read
                 addDetailsPlanning(XMLDoc, objDataReader("ScanImageFieldName"), r_objDataReader, objDataReader("XMLelementName"), objDataReader("XMLParentage"))
             End While
+            objDataReader.Close()
         Catch ex
             Tracer.Trace(ex.Message, True, "Populating Wrapper Fields", False)
         End Try
@@ -638,6 +646,8 @@ Public Class Common
         Catch ex
             Tracer.Trace("Getting application form information. " & ex.Message, True, "", False)
             Exit Function
+        Finally
+            If Not conn Is Nothing Then conn.Close()
         End Try
     End Function
 
@@ -667,6 +677,8 @@ Public Class Common
         Catch ex As Exception
             Tracer.Trace("Getting master Template ID. " & ex.Message, True, "", False)
             Exit Function
+        Finally
+            If Not conn Is Nothing Then conn.Close()
         End Try
     End Function
 
@@ -709,7 +721,10 @@ Public Class Common
                                     boolusevalue = True
                                     'if it is numeric then make sure it is not zero 
                                     If (UCase(Left(strfielname, 3)) = "NUM") And (objOleDbDataReaderArchiveRecord(columnCount) = 0) Then boolusevalue = False
-                                    If boolusevalue Then strSQL = "update archive set " & strfielname & " = '" & objOleDbDataReaderArchiveRecord(columnCount) & "' where recordid = " & objOleDbDataReaderArchive1("recordid")
+                                    If boolusevalue Then
+                                        strSQL = "update archive set " & strfielname & " = ? where recordid = ?"
+                                        getArchiveDataSet(strSQL, m_strconnection, objOleDbDataReaderArchiveRecord(columnCount), objOleDbDataReaderArchive1("recordid")).Close()
+                                    End If
                                 End If
                             End If
                         Next
@@ -783,8 +798,8 @@ Public Class Common
     End Function
     ''' <summary>
     ''' Each call opens its own connection and leaves it open for the returned reader, which is what
-    ''' lets consolidate hold three archive readers at once. Returns Nothing if the connection or
-    ''' the query fails.
+    ''' lets consolidate hold three archive readers at once; closing the reader closes it. Returns
+    ''' Nothing if the connection or the query fails.
     ''' </summary>
     Private Function getArchiveDataSet(ByRef r_strsql As String, ByRef r_connstring As String, ByVal ParamArray v_parameters() As Object) As System.Data.OleDb.OleDbDataReader
         Dim objOleDbCommand As System.Data.OleDb.OleDbCommand
@@ -800,7 +815,7 @@ Public Class Common
                 If objParameter Is Nothing Then objParameter = ""
                 objOleDbCommand.Parameters.Add("?", objParameter)
             Next
-            objOleDbDatareader = objOleDbCommand.ExecuteReader
+            objOleDbDatareader = objOleDbCommand.ExecuteReader(CommandBehavior.CloseConnection)
             Return objOleDbDatareader
         Catch ex
             Tracer.Trace("Carrying out SQL action against archive database." & ex.Message, True, "", False)
@@ -812,7 +827,8 @@ Public Class Common
 #End Region
     ''' <summary>
     ''' v_appformID is an Integer, so only a number reaches the SQL text. The inner join returns
-    ''' only fields that have an XMLdocFields row. The returned reader keeps conn open.
+    ''' only fields that have an XMLdocFields row. The returned reader keeps conn open until it is
+    ''' closed.
     ''' </summary>
     Private Function GetWrapperQuestions(ByVal v_appformID As Integer) As System.Data.OleDb.OleDbDataReader
         Dim conn As System.Data.OleDb.OleDbConnection
@@ -825,8 +841,9 @@ Public Class Common
             strSQL = "SELECT Fields.ScanImageFieldName, AppFormPages.ID_AppForm, Fields.QuestionText, XMLdocFields.XMLElementName, XMLdocFields.XMLParentage " & _
                     " FROM (AppFormPages INNER JOIN Fields ON AppFormPages.ID_AppFormPage = Fields.ID_AppFormPage) INNER JOIN XMLdocFields ON Fields.ID_XMLDocField = XMLdocFields.ID_XMLDocField " & _
                     " WHERE (((AppFormPages.ID_AppForm)=" & v_appformID & "));"
-            'Put the query for all questions of this appform into a data reader and return that
-            Return getMetaDataSet(strSQL, conn)
+            'Put the query for all questions of this appform into a data reader and return that;
+            ' closing the reader closes conn.
+            Return New System.Data.OleDb.OleDbCommand(strSQL, conn).ExecuteReader(CommandBehavior.CloseConnection)
         Catch ex As Exception
             Tracer.Trace("Getting Wrapper Questions. " & ex.Message, True, "", False)
             Exit Function

@@ -86,7 +86,7 @@ Partial Public Class RSForm
         Get
             Try
                 If m_objRSObject Is Nothing Then Return System.Windows.Forms.Application.ProductName
-                ApplicationName = m_objRSObject.ErrorLogDirectory
+                ApplicationName = m_objRSObject.ApplicationName
             Catch ex As Exception
                 ApplicationName = "Resolution.Product"
             End Try

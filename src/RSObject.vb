@@ -183,10 +183,8 @@ Public Class RSObject
                 ' never leaves a partial entry in the document.
                 m_objErrorLog.DocumentElement.AppendChild(a_objError)
                 ' The whole document is rewritten on every write, so the cost grows with the size
-                ' of the log. Save reports failure only through its result, which is not checked
-                ' here, so True means the entry was added in memory.
-                Save()
-                Return True
+                ' of the log. True means the entry reached the file.
+                Return Save()
             End If
 
         Catch a_objException As Exception
@@ -265,7 +263,10 @@ Public Class RSObject
             End If
 
             '--- save the error log to ensure that it is created
-            Save()
+            If Not Save() Then
+                Status = ClassStatus.STATUS_INVALID
+                Return False
+            End If
 
             Status = ClassStatus.STATUS_VALID
             Return True

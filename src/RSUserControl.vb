@@ -88,7 +88,7 @@ Partial Public Class RSUserControl
         Get
             Try
                 If m_objRSObject Is Nothing Then Return System.Windows.Forms.Application.ProductName
-                ApplicationName = m_objRSObject.ErrorLogDirectory
+                ApplicationName = m_objRSObject.ApplicationName
             Catch ex As Exception
                 ApplicationName = "Resolution.Product"
             End Try
@@ -104,7 +104,10 @@ Partial Public Class RSUserControl
             End Try
         End Get
         Set(ByVal Value As String)
-            m_objRSObject.ErrorMessage = Value
+            Try
+                m_objRSObject.ErrorMessage = Value
+            Catch ex As Exception
+            End Try
         End Set
     End Property
 

@@ -49,6 +49,7 @@ Public Class ResolutionError
             ' ShowDialog is modal, so the log entry below is written only after the user closes
             ' the dialog.
             DisplayError.ShowDialog()
+            DisplayError.Dispose()
         End If
 
 

@@ -118,9 +118,10 @@ Public Class SAPApplication
             objDocumentDataRow = Document(v_strFileName)
             If objDocumentDataRow Is Nothing Then
                 ' not exist so add a row and add to it
+                ' The file name is the key, so it is set before the row is added.
                 objDocumentDataRow = DocumentsTable.NewRow()
-                DocumentsTable.Rows.Add(objDocumentDataRow)
                 objDocumentDataRow.Item(m_strFILENAME_XML_TAG) = v_strFileName
+                DocumentsTable.Rows.Add(objDocumentDataRow)
                 Return (v_strFileName)
             Else
                 ' "" means the file name is already listed or the add failed. The caller cannot
@@ -588,8 +589,9 @@ Public Class SAPApplication
             End Try
         End Get
         Set(ByVal Value As String)
-            ' This stores the bare name, and the getter appends ".XML". Setting "A.XML" reads back
-            ' as "A.XML.XML".
+            ' This stores the bare name, and the getter appends ".XML". Setting "A.XML" stores "A",
+            ' so it reads back as "A.XML".
+            If Value IsNot Nothing AndAlso Value.EndsWith(m_strPROCESS_XML_EXTENSION, StringComparison.OrdinalIgnoreCase) Then Value = Value.Substring(0, Value.Length - m_strPROCESS_XML_EXTENSION.Length)
             m_strXMLName = Value
         End Set
     End Property

@@ -16,7 +16,7 @@ Public Class SAPPackage
 
     Public Sub New(ByVal v_strErrorLogDirectory As String, ByVal v_strCABARCDirectory As String)
 
-        MyBase.New(System.Environment.CurrentDirectory, "Resolution.SAP.Packager", v_strCABARCDirectory)
+        MyBase.New(v_strErrorLogDirectory, "Resolution.SAP.Packager", v_strCABARCDirectory)
 
         Try
 

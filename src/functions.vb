@@ -50,9 +50,8 @@ Public Class functions
    End Function
 
    Public Function UpdateSASField(ByVal v_struid As String, ByVal v_ConnectionString As String)
+      Dim objConnection As New OleDb.OleDbConnection
       Try
-         Dim objConnection As New OleDb.OleDbConnection
-
          objConnection.ConnectionString = v_ConnectionString
          objConnection.Open()
          Dim strsql As String = "update archive set SAS_Status = 1, SAS_ToProcess = ? where [serialnumber] = ?"
@@ -71,6 +70,8 @@ Public Class functions
 
       Catch ex As Exception
          Tracer.Trace("Error in Updating SAS." & ex.Message, True, "UpdateForSAS", False)
+      Finally
+         objConnection.Close()
       End Try
    End Function
 
@@ -193,6 +194,8 @@ Public Class functions
          Return r_strlocation
       Catch ex As Exception
          Return ""
+      Finally
+         objConnection.close()
       End Try
    End Function
 
@@ -247,6 +250,8 @@ Public Class functions
          Return r_strApplicant
       Catch ex As Exception
          Return ""
+      Finally
+         objConnection.close()
       End Try
    End Function
 
@@ -341,15 +346,15 @@ Public Class functions
    End Function
 
    Private Function ApplicationSubmission(ByRef r_objdatareader As OleDb.OleDbDataReader, ByRef r_connstring As String, ByRef r_strUID As String) As Boolean
+      ' This connection serves the two wrapper-stage queries below. The reader from
+      ' GetAllArchiveRecords runs on its own connection. Both are closed on every path.
+      Dim dbconnection As New OleDb.OleDbConnection
       Try
          ' Starts False, so a serial number with no row matching the master template ID produces
-         ' no package.
+         ' no package and a False result.
          Dim r_bvaluesAdded As Boolean = False
          'create a new email object.
          Dim objMail As Object = New SMTPEMail(System.Configuration.ConfigurationSettings.AppSettings("Capture.EmailErrorLocation"), "Capture", System.Configuration.ConfigurationSettings.AppSettings("Capture.CABARCDirectory"))
-         ' This connection serves the two wrapper-stage queries below. The reader from
-         ' GetAllArchiveRecords runs on its own connection.
-         Dim dbconnection As New OleDb.OleDbConnection
          Dim srnumber As String = r_objdatareader.Item("serialnumber")
          dbconnection.ConnectionString = r_connstring
          dbconnection.Open()
@@ -384,11 +389,12 @@ Public Class functions
                End If
             End If
          End While
+         dbReaderallarchive.Close()
 
          m_CaptureCommon.PopulateNonTemplateInformation(m_objResolutionXMLDoc, srnumber)
 
-         ' When no row matched or nothing was populated, no file is written and no mail is sent,
-         ' yet the method still returns True.
+         ' When no row matched or nothing was populated, no file is written, no mail is sent and
+         ' the method returns False.
          If r_bvaluesAdded Then
 
 
@@ -494,6 +500,7 @@ Public Class functions
                   alAttachmentnames.Add(myReader2.Item("cabfilename"))
                End While
                myReader2.Close()
+               dbconnection2.Close()
                ' Datagate wrapper xml doc
                alAttachmentnames.Add(r_strResolutionCabFilename)
                alAttachmentnames.Add(IO.Path.Combine(strOutputLocation & "/GeneratedOutput/" & r_objdatareader.Item("serialnumber").ToString & "/", "Planning.XML"))
@@ -506,15 +513,20 @@ Public Class functions
                Dim Filelocation As String = System.Configuration.ConfigurationSettings.AppSettings("Capture.FileLocation")
 
                ' The subject is the UID in braces, so UID 42 gives "{42}"; the body is empty.
-               m_CaptureCommon.send(strDatagateEMail, strFromEMail, "{" & r_strUID.ToString & "}", "", smtpserver, alAttachmentnames)
+               If m_CaptureCommon.send(strDatagateEMail, strFromEMail, "{" & r_strUID.ToString & "}", "", smtpserver, alAttachmentnames) <> SMTPEMail.ClassResult.RESULT_SUCESSFUL Then
+                  Return False
+               End If
             End If
          End If
 
-         Return True
+         Return r_bvaluesAdded
       Catch ex As Exception
          ' Any failure returns False, but files already written to the output folder stay there.
          Tracer.Trace(ex.Message & ex.StackTrace, True, "Template Match function", False)
          Return False
+      Finally
+         dbconnection.Close()
+         If Not m_objConnection Is Nothing Then m_objConnection.Close()
       End Try
    End Function
 

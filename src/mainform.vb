@@ -93,6 +93,7 @@ Public Class mainform
         If Not System.IO.File.Exists(r_selectedDB) Then
 
             detailedError("Database " & r_selectedDB & " does not exist", "Selecting Database", False)
+            m_isDatabaseCorrect = False
             Exit Function
         End If
 
@@ -354,6 +355,7 @@ Public Class mainform
             ' The field name is concatenated, so r_fieldname must be a plain column name. The
             ' filter values are bound by position: templateid, then serialnumber.
             l_strQuery = "select " & r_fieldname & " from archive where templateid = ? and serialnumber = ?"
+            l_oleConnection = New OleDb.OleDbConnection(m_strConnection)
 
             l_oleAdapt = New OleDb.OleDbDataAdapter(l_strQuery, l_oleConnection)
             l_oleAdapt.SelectCommand.Parameters.AddWithValue("templateid", r_templateid)
@@ -381,6 +383,7 @@ Public Class mainform
                     l_oleConnection.Open()
                 End If
                 l_olecommand.ExecuteNonQuery()
+                l_oleConnection.Close()
 
             End If
         Catch
@@ -429,8 +432,8 @@ Public Class mainform
         End Try
         ' end of general GUI tidying.
         Try
-            ' m_objConnection is opened once and reused for every selected row. It takes the
-            ' connection string set by the last display.
+            ' m_objConnection is opened once and reused for every selected row, then closed when
+            ' processing ends. It takes the connection string set by the last display.
             If m_objConnection.State = ConnectionState.Closed Then
                 m_objConnection.ConnectionString = Me.m_strConnection
                 m_objConnection.Open()
@@ -467,7 +470,8 @@ Public Class mainform
                     defaultfailValue = System.Configuration.ConfigurationSettings.AppSettings("Capture.CouncilID") & "-999-" & strSerialNumber
                     ' In version 1.2 each row reassigns m_objSAPApplication from its yes/no flags
                     ' (-1 is Access True). The last matching row decides the object that
-                    ' ProcessBCApplication fills and sends.
+                    ' ProcessBCApplication fills and sends; with no such row nothing is sent.
+                    m_objSAPApplication = Nothing
                     While dr.Read
 
                         Dim FS As functions
@@ -502,11 +506,17 @@ Public Class mainform
                     dr.Close()
 
                     If System.Configuration.ConfigurationSettings.AppSettings("Capture.Version") = "1.2" Then
-                        updateDb = ProcessBCApplication(strSerialNumber, defaultfailValue, Appsnotprocessed, Appsprocessed)
+                        If m_objSAPApplication Is Nothing Then
+                            updateDb = False
+                            Appsnotprocessed += 1
+                        Else
+                            updateDb = ProcessBCApplication(strSerialNumber, defaultfailValue, Appsnotprocessed, Appsprocessed)
+                        End If
                     End If
 
-                    ' For version 1.2, updateDb holds this row's send result. For other versions
-                    ' nothing here assigns it, so it keeps its last value, which starts as True.
+                    ' For version 1.2, updateDb holds this row's send result, False when no row had
+                    ' a type. For other versions nothing here assigns it, so it keeps its last
+                    ' value, which starts as True.
                     If updateDb Then
                         Dim strupdate As String
                         ' -1 is the Access value for True. Every record of the serial number is
@@ -557,6 +567,7 @@ Public Class mainform
         Catch ex As Exception
             detailedError(ex.Message.ToString + vbCrLf + ex.StackTrace, "Processing application", False)
         Finally
+            m_objConnection.Close()
             ' data refresh
             ' with the new data
             Me.BtnDisplay_Click(sender, e)
@@ -618,6 +629,7 @@ Public Class mainform
             ' CreateCABFile signals success with 1.
             If cabresult <> 1 Then
                 MsgBox("Error creating CAB file" & cabfilename & filename)
+                dr.Close()
                 Return False
             End If
 

@@ -291,6 +291,8 @@ Public Class SMTPEMail
                     errormessage = ClassResult.RESULT_ERROR_CABARC_COMMAND_LINE.ToString()
                     Return ClassResult.RESULT_ERROR_CABARC_COMMAND_LINE
                 End If
+                ' A CAB left from an earlier run must not pass for this run's result.
+                If System.IO.File.Exists(v_strCABFullPath) Then System.IO.File.Delete(v_strCABFullPath)
                 'Execute the shell command and wait for it to finish
                 lngShellReturn = Shell(strCabarcCommandLine, AppWinStyle.MinimizedFocus, True)
 

@@ -19,6 +19,9 @@ Namespace Global.System.Data.OleDb
 
         Private m_strConnectionString As String
         Friend Inner As SqliteConnection
+        ' Readers made on this connection; Close closes them first, as OLE DB does, since SQLite
+        ' keeps the file open while one of them is open.
+        Friend Readers As New List(Of SqliteDataReader)
 
         Shared Sub New()
             SqliteFunction.RegisterFunction(GetType(JetLeft))
@@ -66,6 +69,8 @@ Namespace Global.System.Data.OleDb
         End Sub
 
         Public Sub Close()
+            Readers.ForEach(Sub(r) r.Close())
+            Readers.Clear()
             If Not Inner Is Nothing Then Inner.Close()
         End Sub
 
@@ -195,15 +200,24 @@ Namespace Global.System.Data.OleDb
         End Function
 
         Public Function ExecuteReader() As OleDbDataReader
-            Return New OleDbDataReader(MakeCommand().ExecuteReader())
+            Return ExecuteReader(CommandBehavior.Default)
         End Function
 
+        ' CloseConnection is handed on; the other behaviours read as the default here. The SQLite
+        ' command is disposed at once, which SQLite defers until its reader closes; an undisposed
+        ' command would keep the file open after the connection closes.
         Public Function ExecuteReader(ByVal behavior As CommandBehavior) As OleDbDataReader
-            Return ExecuteReader()
+            Dim objCommand As SqliteCommand = MakeCommand()
+            Dim objReader As SqliteDataReader = objCommand.ExecuteReader(behavior And CommandBehavior.CloseConnection)
+            objCommand.Dispose()
+            Connection.Readers.Add(objReader)
+            Return New OleDbDataReader(objReader)
         End Function
 
         Public Function ExecuteNonQuery() As Integer
-            Return MakeCommand().ExecuteNonQuery()
+            Using objCommand As SqliteCommand = MakeCommand()
+                Return objCommand.ExecuteNonQuery()
+            End Using
         End Function
 
         Public Sub Dispose() Implements IDisposable.Dispose

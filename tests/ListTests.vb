@@ -63,12 +63,25 @@ Public Class ListTests
     End Sub
 
     <Fact>
+    Public Sub LookupOfMissingApplicationGivesEmptyTextAndClosesDatabase()
+        NewSetup("1.3")
+        AddPlanningMetadata()
+        Dim objMetadata As Object = New GUI.Common().MakeMetaDataConnection()
+        Dim objFunctions As Object = New GUI.functions
+        Assert.Equal("", objFunctions.getapplicantInfo("2002", "none", ConnectionString("archive"), objMetadata))
+        Assert.Equal("", objFunctions.getLocationInfo("2002", "none", ConnectionString("archive"), objMetadata))
+        objMetadata.Close()
+        Assert.Equal(0, OpenFiles("archive"))
+    End Sub
+
+    <Fact>
     Public Sub DisplayReportsMissingOrWrongDatabase()
         NewSetup("1.2")
         Using objForm As GUI.mainform = ShowMainForm()
             objForm.txtDBlocation.Text = Path("none.mdb")
             objForm.BtnDisplay.PerformClick()
             Assert.Contains("Database " & Path("none.mdb") & " does not exist", ErrorLog())
+            IO.File.Delete(Path("Error.Log"))
 
             Execute("other", "create table archive (recordid integer, serialnumber text, templateid text, imagereference text, created datetime, processed integer)")
             objForm.txtDBlocation.Text = Path("other.mdb")

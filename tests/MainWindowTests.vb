@@ -85,8 +85,9 @@ Public Class MainWindowTests
         NewSetup("1.2")
         SetSettings("Resolution.Verbose", "True")
         Dim strWhere As String = Nothing, strMessage As String = Nothing
+        Dim objDialog As GUI.DisplayError = Nothing
         OnNextTick(Sub()
-                       Dim objDialog As GUI.DisplayError = Application.OpenForms.OfType(Of GUI.DisplayError)().Single()
+                       objDialog = Application.OpenForms.OfType(Of GUI.DisplayError)().Single()
                        strWhere = objDialog.LblWhereErrorOccured.Text
                        strMessage = objDialog.LblDetailedErrorMsg.Text
                        objDialog.Button1.PerformClick()
@@ -95,10 +96,18 @@ Public Class MainWindowTests
         SetSettings("Resolution.Verbose", "False")
         Assert.Equal("Saving package", strWhere)
         Assert.Equal("Disk is full", strMessage)
+        Assert.True(objDialog.IsDisposed)
         Dim objLog As New Xml.XmlDocument
         objLog.LoadXml(ErrorLog())
         Assert.Equal("Capture", objLog.DocumentElement.Name)
         Assert.Contains("Disk is full", objLog.DocumentElement.InnerText)
         Assert.Contains("Saving package", objLog.DocumentElement.InnerText)
+    End Sub
+
+    <Fact>
+    Public Sub ErrorLogInMissingFolderIsNotTakenAsWritten()
+        Dim objLog As New GUI.RSObject("Error", IO.Path.Combine(IO.Path.GetTempPath(), Guid.NewGuid().ToString("N")), "General")
+        Assert.Equal(GUI.RSObject.ClassStatus.STATUS_INVALID, objLog.Status)
+        Assert.False(objLog.WriteError("Disk is full"))
     End Sub
 End Class

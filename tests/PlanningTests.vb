@@ -23,7 +23,9 @@ Public Class PlanningTests
             AddTemplates(objSchemas)
             Dim objReader As Object = ArchiveReader("1234")
             Assert.True(New GUI.functions().ProcessApplication("2002", objReader, ConnectionString("archive"), "U42"))
+            Assert.Equal(0, OpenFiles("metadata"))
             objReader.Close()
+            Assert.Equal(0, OpenFiles("archive"))
 
             Dim strOutput As String = Path("documents/GeneratedOutput/1234/")
             Dim objResolution As New Xml.XmlDocument
@@ -36,6 +38,7 @@ Public Class PlanningTests
             Dim objEntries As Xml.XmlNodeList = objResolution.SelectNodes("/Proposal/FileAttachments/FileAttachment")
             Assert.Equal({"U42.XML", "form.tif", "plan.tif"}, objEntries.Cast(Of Xml.XmlNode)().Select(Function(n) n("FileName").InnerText))
             Assert.Equal("Site plan", objEntries(2)("Description").InnerText)
+            Assert.Equal("plan.CAB", objEntries(2)("CABFilename").InnerText)
             Assert.Equal("Householder", objEntries(2)("AssociatedApplication").InnerText)
             Assert.Equal("MSCF", IO.File.ReadAllText(strOutput & "FullplanningProposal.CAB").Substring(0, 4))
 
@@ -61,6 +64,28 @@ Public Class PlanningTests
                 Assert.Contains("filename=""" & strName & """", strMail)
             Next
         End Using
+    End Sub
+
+    <Fact>
+    Public Sub NoMasterPageOrFailedMailIsReported()
+        NewSetup("1.3")
+        ListTests.AddPlanningMetadata()
+        AddPage("1234", "consolidated", "plan.tif", Nothing, Nothing)
+        Execute("archive", "update archive set templateid = '2012'")
+        Using objSchemas As New SchemaFiles
+            AddTemplates(objSchemas)
+            Dim objReader As Object = ArchiveReader("1234")
+            Assert.False(New GUI.functions().ProcessApplication("2012", objReader, ConnectionString("archive"), "U1"))
+            objReader.Close()
+
+            AddPage("1234", "is_householder", "form.tif", "Ann", "Brown")
+            Execute("archive", "update archive set templateid = '2002' where imagereference = 'form.tif'")
+            objReader = ArchiveReader("1234")
+            Assert.False(New GUI.functions().ProcessApplication("2012", objReader, ConnectionString("archive"), "U2"))
+            objReader.Close()
+            Assert.True(IO.File.Exists(Path("documents/GeneratedOutput/1234/Planning.XML")))
+        End Using
+        Assert.Equal(GUI.SMTPEMail.ClassResult.RESULT_ERROR_MESSAGE_SEND, New GUI.Common().send("to@localhost", "from@localhost", "s", "", "localhost", Nothing))
     End Sub
 
     <Fact>

@@ -54,6 +54,41 @@ Public Class ProcessTests
     End Sub
 
     <Fact>
+    Public Sub ApplicationWithoutTypeIsNotSent()
+        NewSetup("1.2")
+        AddPage("S1", "is_fullplans", "s1p1.tif", "John", "Smith")
+        AddPage("S3", "consolidated", "s3p1.tif", "Tom", "Hill")
+        Execute("archive", "update archive set templateid = '1001' where serialnumber = 'S3'")
+        Using objSchemas As New SchemaFiles, objMail As New MailReceiver
+            objSchemas.AddProgramSchemas()
+            Using objForm As GUI.mainform = ShowMainForm()
+                objForm.BtnDisplay.PerformClick()
+                objForm.BtnProcess.PerformClick()
+                Assert.Equal("1", objForm.LblProcessedVal.Text)
+                Assert.Equal("1", objForm.LblNotProcessedVal.Text)
+            End Using
+            Assert.Contains("Subject: {BC01-999-S1}", objMail.Messages.Single())
+        End Using
+        Assert.Equal(0L, Processed("S3").Rows(0)("processed"))
+    End Sub
+
+    <Fact>
+    Public Sub ProcessAfterChoosingAnotherDatabaseMarksThatDatabase()
+        NewSetup("1.3")
+        ListTests.AddPlanningMetadata()
+        AddPage("P1", "is_HouseholderApplication", "p1.tif", "Ann", "Lee")
+        IO.File.Copy(Path("archive.mdb"), Path("second.mdb"))
+        Using objForm As GUI.mainform = ShowMainForm()
+            objForm.BtnDisplay.PerformClick()
+            objForm.BtnProcess.PerformClick()
+            objForm.txtDBlocation.Text = Path("second.mdb")
+            objForm.BtnDisplay.PerformClick()
+            objForm.BtnProcess.PerformClick()
+        End Using
+        Assert.Equal(-1L, Query("second", "select processed from archive").Rows(0)(0))
+    End Sub
+
+    <Fact>
     Public Sub FailedSendLeavesRowsPending()
         NewSetup("1.2")
         SetSettings("Capture.smtpserver", "localhost")
@@ -92,6 +127,7 @@ Public Class ProcessTests
         Assert.IsType(Of DateTime)(objRow("processedwhen"))
         Assert.Equal(0L, Processed("P2").Rows(0)("processed"))
         Assert.IsType(Of DBNull)(Processed("P2").Rows(0)("SAS_Status"))
+        Assert.Equal(0, OpenFiles("archive"))
     End Sub
 
     <Fact>

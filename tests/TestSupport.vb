@@ -102,14 +102,15 @@ Module TestSupport
         IO.File.WriteAllText(Path("documents/" & image), "scanned page " & image)
     End Sub
 
-    ' The program's reader on the first archive row of a serial number, made through its own OleDb classes.
+    ' The program's reader on the first archive row of a serial number, made through its own OleDb
+    ' classes; closing it closes its connection.
     Public Function ArchiveReader(ByVal serial As String) As Object
         Dim objAssembly As Reflection.Assembly = GetType(GUI.mainform).Assembly
         Dim objConnection As Object = Activator.CreateInstance(objAssembly.GetType("System.Data.OleDb.OleDbConnection"), ConnectionString("archive"))
         objConnection.Open()
         Dim objCommand As Object = Activator.CreateInstance(objAssembly.GetType("System.Data.OleDb.OleDbCommand"), "select * from archive where serialnumber = ? order by recordid", objConnection)
         objCommand.Parameters.AddWithValue("serialnumber", serial)
-        Dim objReader As Object = objCommand.ExecuteReader()
+        Dim objReader As Object = objCommand.ExecuteReader(Data.CommandBehavior.CloseConnection)
         objReader.Read()
         Return objReader
     End Function
@@ -119,6 +120,13 @@ Module TestSupport
         objForm.Show()
         Application.DoEvents()
         Return objForm
+    End Function
+
+    ' How many files of this run's archive or metadata database, journals included, the test
+    ' process holds open. SQLite keeps a closed connection's files open while another connection
+    ' to the same database is open, so this counts leaks once all others are closed.
+    Public Function OpenFiles(ByVal database As String) As Integer
+        Return IO.Directory.GetFiles("/proc/self/fd").Count(Function(f) New Mono.Unix.UnixSymbolicLinkInfo(f).ContentsPath.StartsWith(Path(database & ".mdb")))
     End Function
 
     Public Function ErrorLog() As String
