@@ -720,7 +720,7 @@ Public Class Common
                                 If Not IsDBNull(objOleDbDataReaderArchiveRecord(columnCount)) Then
                                     boolusevalue = True
                                     'if it is numeric then make sure it is not zero 
-                                    If (UCase(Left(strfielname, 3)) = "NUM") And (objOleDbDataReaderArchiveRecord(columnCount) = 0) Then boolusevalue = False
+                                    If (UCase(Left(strfielname, 3)) = "NUM") AndAlso (objOleDbDataReaderArchiveRecord(columnCount) = 0) Then boolusevalue = False
                                     If boolusevalue Then
                                         strSQL = "update archive set " & strfielname & " = ? where recordid = ?"
                                         getArchiveDataSet(strSQL, m_strconnection, objOleDbDataReaderArchiveRecord(columnCount), objOleDbDataReaderArchive1("recordid")).Close()
