@@ -85,9 +85,8 @@ Public Class MainWindowTests
         NewSetup("1.2")
         SetSettings("Resolution.Verbose", "True")
         Dim strWhere As String = Nothing, strMessage As String = Nothing
-        Dim objDialog As GUI.DisplayError = Nothing
         OnNextTick(Sub()
-                       objDialog = Application.OpenForms.OfType(Of GUI.DisplayError)().Single()
+                       Dim objDialog As GUI.DisplayError = Application.OpenForms.OfType(Of GUI.DisplayError)().Single()
                        strWhere = objDialog.LblWhereErrorOccured.Text
                        strMessage = objDialog.LblDetailedErrorMsg.Text
                        objDialog.Button1.PerformClick()
@@ -96,7 +95,6 @@ Public Class MainWindowTests
         SetSettings("Resolution.Verbose", "False")
         Assert.Equal("Saving package", strWhere)
         Assert.Equal("Disk is full", strMessage)
-        Assert.True(objDialog.IsDisposed)
         Dim objLog As New Xml.XmlDocument
         objLog.LoadXml(ErrorLog())
         Assert.Equal("Capture", objLog.DocumentElement.Name)

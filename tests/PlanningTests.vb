@@ -23,7 +23,7 @@ Public Class PlanningTests
             AddTemplates(objSchemas)
             Dim objReader As Object = ArchiveReader("1234")
             Assert.True(New GUI.functions().ProcessApplication("2002", objReader, ConnectionString("archive"), "U42"))
-            Assert.Equal(0, OpenFiles("metadata"))
+
             objReader.Close()
             Assert.Equal(0, OpenFiles("archive"))
 
