@@ -77,8 +77,8 @@ Public Class mainform
             l_label = True
         End If
 
-        Me.txtDBlocation.Visible() = l_locationbox
-        Me.BtnChooseDB.Visible() = l_choosebutton
+        Me.txtDBlocation.Visible = l_locationbox
+        Me.BtnChooseDB.Visible = l_choosebutton
         Me.lblDBlocation.Visible = l_label
     End Sub
 
@@ -102,7 +102,7 @@ Public Class mainform
         Try
             adoConnection.Open(m_strConnection)
         Catch ex As Exception
-            detailedError(ex.Message.ToString + ":" + ex.StackTrace.ToString(), "Error connecting to database" & m_strConnection, False)
+            detailedError(ex.Message + ":" + ex.StackTrace, "Error connecting to database" & m_strConnection, False)
             m_isDatabaseCorrect = False
             DBValid = False
             Exit Function
@@ -119,7 +119,7 @@ Public Class mainform
             fieldexists("created", adoConnection)
             fieldexists("description", adoConnection)
         Catch ex As Exception
-            detailedError(ex.Message.ToString + ":" + ex.StackTrace.ToString(), "Processing Display of Data in Database", False)
+            detailedError(ex.Message + ":" + ex.StackTrace, "Processing Display of Data in Database", False)
             m_isDatabaseCorrect = False
         Finally
             adoConnection.Close()
@@ -189,14 +189,13 @@ Public Class mainform
                 m_strConnection = "Provider=Microsoft.Jet.OLEDB.4.0; Ole DB Services=-4;Data Source=" & Me.txtDBlocation.Text
 
                 Try
-                    v_oleconnection = Nothing
                     ' Not opened here; Fill opens and closes the connection itself.
                     v_oleconnection = New OleDb.OleDbConnection(m_strConnection)
                     Dim fns As New functions
                     fns.PopulateTemplateIDs(m_strConnection)
 
                 Catch ex As Exception
-                    detailedError(ex.Message.ToString() + ":" + ex.StackTrace.ToString(), "Processing Display of Data in Database", False)
+                    detailedError(ex.Message + ":" + ex.StackTrace, "Processing Display of Data in Database", False)
                 End Try
 
                 Dim v_applicant1fld As String = System.Configuration.ConfigurationSettings.AppSettings("Capture.Display.applicant1fld")
@@ -264,7 +263,7 @@ Public Class mainform
                     ' Moved column 8 to column 1
                     Me.DataGrid1.Cols.Move(8, 1)
                 End If
-                Dim selArraysize As Integer
+                Dim columnIndex As Integer
 
                 Dim cDateStyle As C1.Win.C1FlexGrid.CellStyle
                 Dim metadataconnection As OleDb.OleDbConnection
@@ -299,8 +298,8 @@ Public Class mainform
                 ' Set all other fields in the display to be un-editable
                 ' need to add a check to see if the field can be converted into a readable
                 ' number
-                For selArraysize = 2 To workapp.Tables(0).Columns.Count
-                    Me.DataGrid1.Cols(selArraysize).AllowEditing = False
+                For columnIndex = 2 To workapp.Tables(0).Columns.Count
+                    Me.DataGrid1.Cols(columnIndex).AllowEditing = False
                 Next
                 ' allow the first column to be seen and to be editable
                 Me.DataGrid1.Cols(1).Visible = True
@@ -322,7 +321,7 @@ Public Class mainform
             End If
 
         Catch ex As Exception
-            detailedError(ex.Message.ToString + ":" + ex.StackTrace.ToString(), "Processing Display of Data in Database", False)
+            detailedError(ex.Message + ":" + ex.StackTrace, "Processing Display of Data in Database", False)
 
 
         Finally
@@ -398,13 +397,13 @@ Public Class mainform
     ''' Capture.Version. It then marks all the records processed and refreshes the list.
     ''' </summary>
     Private Sub BtnProcess_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnProcess.Click
-        Dim countOfColumns As Integer
+        Dim countOfRows As Integer
         Dim Appsnotprocessed As Integer = 0, Appsprocessed As Integer = 0
         Dim TotalProcessed As Long
         Dim v_oleAdapt As OleDb.OleDbDataAdapter
         Dim dsWorkApp As New DataSet
 
-        countOfColumns = 0
+        countOfRows = 0
         Appsnotprocessed = 0
         Appsprocessed = 0
 
@@ -439,15 +438,15 @@ Public Class mainform
                 m_objConnection.Open()
             End If
             ' Rows.Count includes the header row, so this visits each data row once.
-            While countOfColumns < Me.DataGrid1.Rows.Count - 1
+            While countOfRows < Me.DataGrid1.Rows.Count - 1
                 ' tiny piece of code to show who well the processing is going
-                Me.lblRecordstoProcessVal.Text = (countOfColumns + 1).ToString
+                Me.lblRecordstoProcessVal.Text = (countOfRows + 1).ToString
                 Me.Update()
 
-                ' Cols(1) is the Process ? checkbox column. countOfColumns counts data rows from
+                ' Cols(1) is the Process ? checkbox column. countOfRows counts data rows from
                 ' zero and grid row 0 is the header, so data row n is grid row n + 1.
-                If Me.DataGrid1.Cols(1)(countOfColumns + 1) Then
-                    Dim nullobject As OleDb.OleDbCommand, defaultfailValue As String
+                If Me.DataGrid1.Cols(1)(countOfRows + 1) Then
+                    Dim strUID As String
                     Dim sqltext As String
                     Dim strSerialNumber As String
                     Dim objcommand As OleDb.OleDbCommand
@@ -456,7 +455,7 @@ Public Class mainform
 
                     ' Column 2 holds SerialNumber because the checkbox column was moved in front
                     ' of it.
-                    strSerialNumber = Me.DataGrid1.Cols(2)(countOfColumns + 1)
+                    strSerialNumber = Me.DataGrid1.Cols(2)(countOfRows + 1)
                     ' Rows whose templateid is 'unknown' are left out of the type detection only.
                     ' ProcessBCApplication reads every row of the serial number.
                     sqltext = "select * from archive where [serialnumber] = ? and templateid <> 'unknown' "
@@ -467,7 +466,7 @@ Public Class mainform
                     dr = objcommand.ExecuteReader()
                     ' Identifier passed on as the package uid. For example, CouncilID ABC and
                     ' serial 1234 give ABC-999-1234.
-                    defaultfailValue = System.Configuration.ConfigurationSettings.AppSettings("Capture.CouncilID") & "-999-" & strSerialNumber
+                    strUID = System.Configuration.ConfigurationSettings.AppSettings("Capture.CouncilID") & "-999-" & strSerialNumber
                     ' In version 1.2 each row reassigns m_objSAPApplication from its yes/no flags
                     ' (-1 is Access True). The last matching row decides the object that
                     ' ProcessBCApplication fills and sends; with no such row nothing is sent.
@@ -510,7 +509,7 @@ Public Class mainform
                             updateDb = False
                             Appsnotprocessed += 1
                         Else
-                            updateDb = ProcessBCApplication(strSerialNumber, defaultfailValue, Appsnotprocessed, Appsprocessed)
+                            updateDb = ProcessBCApplication(strSerialNumber, strUID, Appsnotprocessed, Appsprocessed)
                         End If
                     End If
 
@@ -523,7 +522,6 @@ Public Class mainform
                         ' marked, which moves the application from the pending list (Processed =
                         ' 0) to the submitted list (Processed = -1).
                         strupdate = "update archive set processed = -1, processedwhen = ? where [serialnumber] = ?"
-                        nullobject = New OleDb.OleDbCommand(strupdate)
                         ' OleDb binds ? placeholders by position, not by name. The parameters are
                         ' therefore cleared and added in placeholder order: the date first, then
                         ' the serial number.
@@ -547,7 +545,7 @@ Public Class mainform
                     ' Unchecked rows are counted as not processed.
                     Appsnotprocessed += 1
                 End If
-                countOfColumns += 1
+                countOfRows += 1
             End While
             Me.lblRecordsToProcess.Visible = False
             Me.lblRecordstoProcessVal.Visible = False
@@ -565,7 +563,7 @@ Public Class mainform
             Me.BtnDisplay_Click(sender, e)
             Me.Update()
         Catch ex As Exception
-            detailedError(ex.Message.ToString + vbCrLf + ex.StackTrace, "Processing application", False)
+            detailedError(ex.Message + vbCrLf + ex.StackTrace, "Processing application", False)
         Finally
             m_objConnection.Close()
             ' data refresh
@@ -626,8 +624,7 @@ Public Class mainform
             cabfilename = objSMTP.GetCABFileFullPath(filename)
             cabresult = objSMTP.CreateCABFile(cabfilename, filename)
 
-            ' CreateCABFile signals success with 1.
-            If cabresult <> 1 Then
+            If cabresult <> SMTPEMail.ClassResult.RESULT_SUCESSFUL Then
                 MsgBox("Error creating CAB file" & cabfilename & filename)
                 dr.Close()
                 Return False
@@ -690,7 +687,7 @@ Public Class mainform
     ''' in this view.
     ''' </summary>
     Private Sub BtnSubmittedApps_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSubmittedApps.Click
-        Dim selArraysize As Integer, GridEntry1 As Integer
+        Dim columnIndex As Integer, GridEntry1 As Integer
 
         Dim v_oleconnection As OleDb.OleDbConnection
         Dim v_oleAdapt As OleDb.OleDbDataAdapter
@@ -730,12 +727,11 @@ Public Class mainform
                 m_strConnection = "Provider=Microsoft.Jet.OLEDB.4.0; Ole DB Services=-4;Data Source=" & Me.txtDBlocation.Text
 
                 Try
-                    v_oleconnection = Nothing
                     v_oleconnection = New OleDb.OleDbConnection(m_strConnection)
                     Dim fns As New functions
                     fns.PopulateTemplateIDs(m_strConnection)
                 Catch ex As Exception
-                    detailedError(ex.Message.ToString + ":" + ex.StackTrace.ToString(), "Processing Display of Data in Database", False)
+                    detailedError(ex.Message + ":" + ex.StackTrace, "Processing Display of Data in Database", False)
                 End Try
 
                 Dim v_applicant1fld As String = System.Configuration.ConfigurationSettings.AppSettings("Capture.Display.applicant1fld")
@@ -811,8 +807,8 @@ Public Class mainform
                 ' Set all other fields in the display to be un-editable
                 ' need to add a check to see if the field can be converted into a readable
                 ' number
-                For selArraysize = 2 To workapp.Tables(0).Columns.Count
-                    Me.DataGrid2.Cols(selArraysize).AllowEditing = False
+                For columnIndex = 2 To workapp.Tables(0).Columns.Count
+                    Me.DataGrid2.Cols(columnIndex).AllowEditing = False
                 Next
                 Me.DataGrid2.Cols(0).Visible = False
                 Try
@@ -834,7 +830,7 @@ Public Class mainform
             End If
 
         Catch ex As Exception
-            detailedError(ex.Message.ToString + ":" + ex.StackTrace.ToString(), "Processing Display of Data in Database", False)
+            detailedError(ex.Message + ":" + ex.StackTrace, "Processing Display of Data in Database", False)
         Finally
 
         End Try
@@ -885,18 +881,18 @@ Public Class mainform
     End Sub
 
     Private Sub BtnSelect_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnSelect.Click
-        Dim countOfColumns As Integer
+        Dim countOfRows As Integer
         ' The button text doubles as the toggle state.
         If UCase(Me.BtnSelect.Text) = "SELECT ALL" Then
             Me.BtnSelect.Text = "Deselect All"
-            For countOfColumns = 1 To Me.DataGrid1.Rows.Count - 1
-                Me.DataGrid1.SetCellCheck(countOfColumns, 1, C1.Win.C1FlexGrid.CheckEnum.Checked)
+            For countOfRows = 1 To Me.DataGrid1.Rows.Count - 1
+                Me.DataGrid1.SetCellCheck(countOfRows, 1, C1.Win.C1FlexGrid.CheckEnum.Checked)
             Next
 
         Else
             Me.BtnSelect.Text = "Select All"
-            For countOfColumns = 1 To Me.DataGrid1.Rows.Count - 1
-                Me.DataGrid1.SetCellCheck(countOfColumns, 1, C1.Win.C1FlexGrid.CheckEnum.Unchecked)
+            For countOfRows = 1 To Me.DataGrid1.Rows.Count - 1
+                Me.DataGrid1.SetCellCheck(countOfRows, 1, C1.Win.C1FlexGrid.CheckEnum.Unchecked)
             Next
         End If
 
