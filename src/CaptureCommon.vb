@@ -343,7 +343,7 @@ Public Class CaptureCommon : Inherits SMTPEMail
             Dim strdocumentlocation As String
             Dim strCABFileName As String
             Dim dthistrecorddate As Date
-            Dim st As String
+            Dim strFileDescription As String
 
             ' One CAB file is made per archive row for this serial. A failure returns False at
             ' once: earlier rows keep their CAB and updated record, and later rows are left as
@@ -353,14 +353,14 @@ Public Class CaptureCommon : Inherits SMTPEMail
                 'since the cab file is being created per row in the archive file.
                 'this is different from other installations which put several rows into 1 CAB file!
                 strdocumentlocation = System.Configuration.ConfigurationSettings.AppSettings("Capture.FileLocation") & oleDR.Item("imagereference")
-                st = oleDR.Item("mem01").ToString
+                strFileDescription = oleDR.Item("mem01").ToString
                 strDocName = System.IO.Path.GetFileName(strdocumentlocation)
                 strNewFileName = SAPApplication.CheckDocumentName(strDocName)
                 strCABFileName = eMail.GetCABFileFullPath(strdocumentlocation)  'to get the full path to the destination CAB file
                 If strdocumentlocation <> "" Then
                     result = eMail.CreateCABFile(strCABFileName, strdocumentlocation)
-                    ' CreateCABFile signals success with 1; any other value ends the whole run.
-                    If result <> 1 Then
+                    ' Any other result ends the whole run.
+                    If result <> SMTPEMail.ClassResult.RESULT_SUCESSFUL Then
                         MsgBox("Error creating CAB file")
                         cbok = False
                         Return False
@@ -402,7 +402,7 @@ Public Class CaptureCommon : Inherits SMTPEMail
                     oleCmdupdate.Dispose()
                     oleconnupdate.Close()
                     Dim objcommon As New Common
-                    objcommon.addfileAttachmentLeavesPP(v_objXMLdocument, strNewFileName, st, If(strCABFileName, ""), v_apptype)
+                    objcommon.addfileAttachmentLeavesPP(v_objXMLdocument, strNewFileName, strFileDescription, If(strCABFileName, ""), v_apptype)
                 End If
             End While
             oleDR.Close()

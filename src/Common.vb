@@ -325,8 +325,7 @@ Public Class Common
         Dim objXMLNode As System.Xml.XmlNode
         Dim objSMTP As SMTPEMail
         Dim fileall As Boolean
-        Dim tempFilePath As String
-        Dim FileDescription
+        Dim strFileDescription As String
         Try
             objOleDbConnection = New System.Data.OleDb.OleDbConnection
             objOleDbConnection.ConnectionString = r_ConnString
@@ -342,22 +341,21 @@ Public Class Common
             strCABarcDirectory = System.Configuration.ConfigurationSettings.AppSettings("Capture.CABARCDirectory")
             ' The CAB helpers belong to an SMTPEMail built with the e-mail error folder and the
             ' CABARC directory from the app settings.
-            FileDescription = New SMTPEMail(strEmailErrorPath, "Capture", strCABarcDirectory)
+            objSMTP = New SMTPEMail(strEmailErrorPath, "Capture", strCABarcDirectory)
             While objOleDbDataReader.Read
                 'Retrieve the images
                 strFilePath = System.Configuration.ConfigurationSettings.AppSettings("Capture.FileLocation") & objOleDbDataReader("imagereference")
                 ' mem01 becomes the attachment Description.
-                tempFilePath = objOleDbDataReader("mem01").ToString
+                strFileDescription = objOleDbDataReader("mem01").ToString
                 strCheckFileName = System.IO.Path.GetFileName(strFilePath)
 
                 ' The XML lists the checked name, while the archive row keeps the full
                 ' strFilePath.
                 strCheckFileName = SAPApplication.CheckDocumentName(strCheckFileName)
-                strCABFilePath = FileDescription.GetCABFileFullPath(strFilePath)
+                strCABFilePath = objSMTP.GetCABFileFullPath(strFilePath)
                 If strFilePath <> "" Then
-                    lngResult = FileDescription.CreateCABFile(strCABFilePath, strFilePath)
-                    ' Only a result of 1 counts as a created CAB.
-                    If lngResult <> 1 Then
+                    lngResult = objSMTP.CreateCABFile(strCABFilePath, strFilePath)
+                    If lngResult <> ClassResult.RESULT_SUCESSFUL Then
                         MsgBox("Error creating CAB file")
                         retcode = False
                         Return False
@@ -395,7 +393,7 @@ Public Class Common
 
                     'Add XML file leaf
                     objCommon = New Common()
-                    objCommon.addfileAttachmentLeavesPP(v_objXMLdocument, strCheckFileName, tempFilePath, strCABFilePath & "", v_apptype)
+                    objCommon.addfileAttachmentLeavesPP(v_objXMLdocument, strCheckFileName, strFileDescription, strCABFilePath & "", v_apptype)
                 End If
             End While
             objOleDbDataReader.Close()
