@@ -6,7 +6,7 @@ Imports System.io
 ''' </summary>
 Public Class functions
    Private m_objSAPApplication As SAPApplication
-   Private m_CaptureCommon As New Common
+   Private m_objCommon As New Common
    Private m_strToAddress As String
    Private m_objConnection As OleDb.OleDbConnection
    ''' <summary>
@@ -140,7 +140,7 @@ Public Class functions
          ' Any other ID, including every 1.3 planning ID, is named from the application form info.
          Case Else
             'old system cleanup
-            Return m_CaptureCommon.GetApplicationFormInfo(v_templateID, "nameofform")
+            Return m_objCommon.GetApplicationFormInfo(v_templateID, "nameofform")
       End Select
    End Function
 
@@ -156,16 +156,16 @@ Public Class functions
    '''  </summary>
    ''' <param name="r_templateID">TemplateID of record we want the location for</param>
    ''' <param name="r_serialnumber">Serial number of record we want the location for</param>
-   ''' <param name="r_objconn">Connection string to the database</param>
+   ''' <param name="r_connstring">Connection string to the database</param>
    ''' <param name="r_dbconn">database connection object</param>
    ''' <returns>If an exception occurs, return "" otherwise return the location of the applicant as specified in the XML info file</returns>
-   Public Function getLocationInfo(ByRef r_templateID As String, ByRef r_serialnumber As String, ByRef r_objconn As String, ByRef r_dbconn As OleDb.OleDbConnection)
-      Dim objConnection As Object = New OleDb.OleDbConnection(r_objconn)
+   Public Function getLocationInfo(ByRef r_templateID As String, ByRef r_serialnumber As String, ByRef r_connstring As String, ByRef r_dbconn As OleDb.OleDbConnection)
+      Dim objConnection As Object = New OleDb.OleDbConnection(r_connstring)
       Try
          ' pull out field names for the locaton (from the database)
-         Dim field1 As String = m_CaptureCommon.GetFldnameGivenXMLInfo(System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location1.ElementName"), System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location1.ElementParentage"), CInt(r_templateID), r_dbconn)
-         Dim field2 As String = m_CaptureCommon.GetFldnameGivenXMLInfo(System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location2.ElementName"), System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location2.ElementParentage"), CInt(r_templateID), r_dbconn)
-         Dim field3 As String = m_CaptureCommon.GetFldnameGivenXMLInfo(System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location3.ElementName"), System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location3.ElementParentage"), CInt(r_templateID), r_dbconn)
+         Dim field1 As String = m_objCommon.GetFldnameGivenXMLInfo(System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location1.ElementName"), System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location1.ElementParentage"), CInt(r_templateID), r_dbconn)
+         Dim field2 As String = m_objCommon.GetFldnameGivenXMLInfo(System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location2.ElementName"), System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location2.ElementParentage"), CInt(r_templateID), r_dbconn)
+         Dim field3 As String = m_objCommon.GetFldnameGivenXMLInfo(System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location3.ElementName"), System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.Location3.ElementParentage"), CInt(r_templateID), r_dbconn)
 
 
          'hopefully give the location details as they appear in the database
@@ -228,8 +228,8 @@ Public Class functions
       Dim objConnection As Object = New OleDb.OleDbConnection(r_connstring)
       Try
          ' pull out field names for the applicant (from the database)
-         Dim field1 As String = m_CaptureCommon.GetFldnameGivenXMLInfo(System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.ApplicantTitle.ElementName"), System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.ApplicantTitle.ElementParentage"), CInt(r_templateID), r_dbconn)
-         Dim field2 As String = m_CaptureCommon.GetFldnameGivenXMLInfo(System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.ApplicantSurname.ElementName"), System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.ApplicantSurname.ElementParentage"), CInt(r_templateID), r_dbconn)
+         Dim field1 As String = m_objCommon.GetFldnameGivenXMLInfo(System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.ApplicantTitle.ElementName"), System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.ApplicantTitle.ElementParentage"), CInt(r_templateID), r_dbconn)
+         Dim field2 As String = m_objCommon.GetFldnameGivenXMLInfo(System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.ApplicantSurname.ElementName"), System.Configuration.ConfigurationSettings.AppSettings("Capture.XMLData.ApplicantSurname.ElementParentage"), CInt(r_templateID), r_dbconn)
 
          Dim str_sql As String = "SELECT " & field1 & " + ' ' + " & field2 & " as Applicant " & _
                                   " FROM Archive " & _
@@ -363,12 +363,12 @@ Public Class functions
          ' Archive rows with this serial number and the master template ID feed the resolution XML
          ' and the form leaves. Rows with any other template ID are sent as drawing attachments
          ' further down.
-         Dim sTempalteID As Object = m_CaptureCommon.GetmasterTemplateID(r_objdatareader.Item("templateid"))
+         Dim sTempalteID As Object = m_objCommon.GetmasterTemplateID(r_objdatareader.Item("templateid"))
 
-         Dim strResolutionSchemaFileName As String = m_CaptureCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "XMLDocumentTemplate")
+         Dim strResolutionSchemaFileName As String = m_objCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "XMLDocumentTemplate")
          Dim strResolutionSchemaFile As String = IO.Path.Combine(Application.StartupPath & "/schema/", strResolutionSchemaFileName)
 
-         Dim strDatagateSchemaFileName As String = m_CaptureCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "DataSpaceXMLDocument")
+         Dim strDatagateSchemaFileName As String = m_objCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "DataSpaceXMLDocument")
          Dim strDatagateSchemaFile As String = IO.Path.Combine(Application.StartupPath & "/schema/", strDatagateSchemaFileName)
          Dim r_strapptype As String
 
@@ -385,13 +385,13 @@ Public Class functions
                If Not IsDBNull(dbReaderallarchive.Item("templateid")) Then
                   ' The flag is overwritten for every matching row, so only the result for the
                   ' last row with the master template ID decides whether the package is built.
-                  r_bvaluesAdded = m_CaptureCommon.PopulateGenericItems(m_objResolutionXMLDoc, dbReaderallarchive)
+                  r_bvaluesAdded = m_objCommon.PopulateGenericItems(m_objResolutionXMLDoc, dbReaderallarchive)
                End If
             End If
          End While
          dbReaderallarchive.Close()
 
-         m_CaptureCommon.PopulateNonTemplateInformation(m_objResolutionXMLDoc, srnumber)
+         m_objCommon.PopulateNonTemplateInformation(m_objResolutionXMLDoc, srnumber)
 
          ' When no row matched or nothing was populated, no file is written, no mail is sent and
          ' the method returns False.
@@ -432,9 +432,9 @@ Public Class functions
 
                'fill up the datagate XML file 
                m_datagateXMLDoc.Load(strDatagateSchemaFile)
-               m_strToAddress = m_CaptureCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "SendToEmailAddress")
+               m_strToAddress = m_objCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "SendToEmailAddress")
                'populate the global fields in the datagate xml template
-               m_CaptureCommon.populateWrapperFields(m_datagateXMLDoc, r_strResolutionXMLFilename, r_objdatareader, r_strUID, m_CaptureCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "NameOFForm"), m_CaptureCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "id_appform"))
+               m_objCommon.populateWrapperFields(m_datagateXMLDoc, r_strResolutionXMLFilename, r_objdatareader, r_strUID, m_objCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "NameOFForm"), m_objCommon.GetApplicationFormInfo(r_objdatareader.Item("templateid"), "id_appform"))
 
                'add CAB file attachment 
                Dim SqlString As String
@@ -451,7 +451,7 @@ Public Class functions
                ' Each master-template row becomes an application form leaf described as the type
                ' plus " Development", for example "Householder Development".
                Do While myReader1.Read
-                  m_CaptureCommon.addapplicationformLeaves(m_datagateXMLDoc, myReader1.Item("filename").ToString, r_strapptype & " Development", r_strapptype, myReader1.Item("cabfilename"))
+                  m_objCommon.addapplicationformLeaves(m_datagateXMLDoc, myReader1.Item("filename").ToString, r_strapptype & " Development", r_strapptype, myReader1.Item("cabfilename"))
                Loop
                myReader1.Close()
 
@@ -468,14 +468,14 @@ Public Class functions
                ' Every other row is treated as a drawing; its description, number, revision and
                ' sheet come from the columns named in config.
                Do While myReader1.Read
-                  strDescription = m_CaptureCommon.GetFileDescription(myReader1, System.Configuration.ConfigurationSettings.AppSettings("Capture.Drawing.Description"))
-                  strDrawingNumber = m_CaptureCommon.GetField(myReader1, System.Configuration.ConfigurationSettings.AppSettings("Capture.Drawing.DrawingNumber"), "1")
-                  strDrawingRevision = m_CaptureCommon.GetField(myReader1, System.Configuration.ConfigurationSettings.AppSettings("Capture.Drawing.Revisionnumber"), "a")
-                  strDrawingSheetNum = m_CaptureCommon.GetField(myReader1, System.Configuration.ConfigurationSettings.AppSettings("Capture.Drawing.SheetNumber"), "1")
-                  m_CaptureCommon.addfileAttachmentLeaves(m_datagateXMLDoc, myReader1.Item("filename").ToString, strDescription, myReader1.Item("cabfilename").ToString, r_strapptype, strDrawingNumber, strDrawingSheetNum, strDrawingRevision)
+                  strDescription = m_objCommon.GetFileDescription(myReader1, System.Configuration.ConfigurationSettings.AppSettings("Capture.Drawing.Description"))
+                  strDrawingNumber = m_objCommon.GetField(myReader1, System.Configuration.ConfigurationSettings.AppSettings("Capture.Drawing.DrawingNumber"), "1")
+                  strDrawingRevision = m_objCommon.GetField(myReader1, System.Configuration.ConfigurationSettings.AppSettings("Capture.Drawing.Revisionnumber"), "a")
+                  strDrawingSheetNum = m_objCommon.GetField(myReader1, System.Configuration.ConfigurationSettings.AppSettings("Capture.Drawing.SheetNumber"), "1")
+                  m_objCommon.addfileAttachmentLeaves(m_datagateXMLDoc, myReader1.Item("filename").ToString, strDescription, myReader1.Item("cabfilename").ToString, r_strapptype, strDrawingNumber, strDrawingSheetNum, strDrawingRevision)
                Loop
                myReader1.Close()
-               m_CaptureCommon.deletenode(m_datagateXMLDoc, "FileAttachment", 0)
+               m_objCommon.deletenode(m_datagateXMLDoc, "FileAttachment", 0)
 
                ' The same Planning.XML path is rebuilt for the attachment list below, so both must
                ' stay identical.
@@ -513,7 +513,7 @@ Public Class functions
                Dim Filelocation As String = System.Configuration.ConfigurationSettings.AppSettings("Capture.FileLocation")
 
                ' The subject is the UID in braces, so UID 42 gives "{42}"; the body is empty.
-               If m_CaptureCommon.send(strDatagateEMail, strFromEMail, "{" & r_strUID.ToString & "}", "", smtpserver, alAttachmentnames) <> SMTPEMail.ClassResult.RESULT_SUCESSFUL Then
+               If m_objCommon.send(strDatagateEMail, strFromEMail, "{" & r_strUID.ToString & "}", "", smtpserver, alAttachmentnames) <> SMTPEMail.ClassResult.RESULT_SUCESSFUL Then
                   Return False
                End If
             End If
