@@ -92,8 +92,8 @@ Public Class Tracer
    Public Shared Sub Trace(ByVal msg As String, Optional ByVal v_stacktrace As Boolean = True, Optional ByVal v_filename As String = "", Optional ByVal v_AddToGeneric As Boolean = False)
 
       Dim msgIndented As String
-      Dim msgRedundant As String
-      Dim lineNumber As String
+      Dim msgSpecific As String
+      Dim msgGeneric As String
       ' Every call uses this fixed ID and name, so all output shares the "Unknown" folder.
       Dim userID As Integer = 999
       Dim username As String = "Unknown"
@@ -145,24 +145,24 @@ Public Class Tracer
             ' Frame 0 is Trace, so frame 2 is the caller of the method that called Trace.
             Dim sf As StackFrame = st.GetFrame(2)
 
-            msgRedundant = Now.ToString("HH:mm:ss") & " : Method Name: " & sf.GetMethod.Name & ", Line Number: " & sf.GetFileLineNumber & ". " & msgIndented & msg
+            msgSpecific = Now.ToString("HH:mm:ss") & " : Method Name: " & sf.GetMethod.Name & ", Line Number: " & sf.GetFileLineNumber & ". " & msgIndented & msg
          Else
             'Used for hiding stack trace for less-important messages
-            msgRedundant = Now.ToString("HH:mm:ss") & " : ~ " & msgIndented & msg
+            msgSpecific = Now.ToString("HH:mm:ss") & " : ~ " & msgIndented & msg
          End If
 
          ' The log file should exist by the time we get here.
          Dim _writer As StreamWriter = File.AppendText(specificFile)
-         _writer.WriteLine(msgRedundant)
+         _writer.WriteLine(msgSpecific)
          ' Closing after each line keeps the file from being held open between calls.
          CloseWriter(_writer)
 
          If v_AddToGeneric Then
-            lineNumber = Now.ToString("HH:mm:ss") & " ~ " & msgIndented & msg
+            msgGeneric = Now.ToString("HH:mm:ss") & " ~ " & msgIndented & msg
 
             ' The log file should exist by the time we get here.
             _writer = File.AppendText(genericFile)
-            _writer.WriteLine(lineNumber)
+            _writer.WriteLine(msgGeneric)
             CloseWriter(_writer)
          End If
       Catch e As IOException
