@@ -1,7 +1,7 @@
 ' Stand-in for the ADODB and ADOX COM libraries (Connection; Catalog, Table, Column), which mainform
 ' uses to check the archive table's columns. There is no COM here: these read the same database
 ' files as the OleDb stand-in, through it. A missing table or column throws, as ADOX does.
-Namespace ADODB
+Namespace Global.ADODB
     Public Class Connection
         Friend Database As System.Data.OleDb.OleDbConnection
 
@@ -16,7 +16,7 @@ Namespace ADODB
     End Class
 End Namespace
 
-Namespace ADOX
+Namespace Global.ADOX
     Public Class Catalog
         Public ActiveConnection As ADODB.Connection
 
